@@ -1,0 +1,8 @@
+Namespace My
+    Partial Friend Class MyApplication
+        <Global.System.Diagnostics.DebuggerStepThroughAttribute()>
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.SyroVia.MainWindow
+        End Sub
+    End Class
+End Namespace
