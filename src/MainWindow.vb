@@ -77,6 +77,7 @@ Public Class MainWindow
                 Else
                     'set app type
                     Config.AppType = m_online_args.Channel
+                    m_launched_by_online = True
                 End If
             End If
         Catch ex As Exception
