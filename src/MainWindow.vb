@@ -412,7 +412,7 @@ Public Class MainWindow
         Dim exit_process As Boolean = False
         Try
             Dim proc As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessById(Config.ParentProcessID)
-            If proc Is Nothing Then
+            If proc Is Nothing OrElse proc.HasExited Then
                 exit_process = True
             ElseIf proc.StartInfo.FileName.ToLower() = Config.ParentProcessFileName.ToLower() Then
                 exit_process = True
