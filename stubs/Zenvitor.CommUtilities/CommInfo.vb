@@ -1,20 +1,16 @@
 ' Stand-in for the vendor library's CommInfo and CommProduct (Zenvitor.CommUtilities): the running
 ' application's identity, window and addresses, as the other parts of the library read them.
 Public Class CommInfo
-    Private Shared m_window As CommWindowInfo
-
     Public Shared Property AppInfo As CommAppInfo
     Public Shared Property UrlInfo As CommUrlInfo
 
     Public Shared Sub Init(ByVal window As CommWindowInfo, ByVal app As CommAppInfo, ByVal url As CommUrlInfo)
-        m_window = window
         AppInfo = app
         UrlInfo = url
         Log.Comm.i(String.Format("CommInfo: window {0}, app {1} {2} ({3}), home {4}", window?.Handle, app?.Name, app?.Version, app?.LanguageCode, url?.Home))
     End Sub
 
     Public Shared Sub Dispose()
-        m_window = Nothing
         AppInfo = Nothing
         UrlInfo = Nothing
     End Sub

@@ -85,7 +85,7 @@ Public Class Utils
     ''' Calls back every interval with the milliseconds so far, until the callback returns True, or
     ''' once when repeat is False.
     ''' </summary>
-    Public Shared Function ScheduledTimerWithInterval(ByVal interval As Integer, ByVal repeat As Boolean, ByVal callback As Func(Of Long, Boolean)) As Timers.Timer
+    Public Shared Sub ScheduledTimerWithInterval(ByVal interval As Integer, ByVal repeat As Boolean, ByVal callback As Func(Of Long, Boolean))
         Dim total As Long = 0
         Dim timer As New Timers.Timer(interval) With {.AutoReset = repeat}
         AddHandler timer.Elapsed, Sub()
@@ -102,8 +102,7 @@ Public Class Utils
             m_timers.Add(timer)
         End SyncLock
         timer.Start()
-        Return timer
-    End Function
+    End Sub
 
     ''' <summary>
     ''' The stand-in's encoding of the online launcher's arguments is Base64 of UTF-8; text that
