@@ -176,7 +176,7 @@ Public Class PdfToXXX
             .SmoothingMode = SmoothingMode.AntiAlias
             .InterpolationMode = InterpolationMode.HighQualityBicubic
             .PixelOffsetMode = PixelOffsetMode.Half
-            .DrawRectangle(Pens.Black, 0, 0, Me.Width, Me.Height)
+            .DrawRectangle(Pens.Black, 0, 0, Me.ClientSize.Width - 1, Me.ClientSize.Height - 1)
         End With
     End Sub
 
@@ -251,6 +251,9 @@ Public Class PdfToXXX
                 End If
 
                 MessageBox.Show(Me, If(message, Result.State.ToString()), Result.State.ToString())
+            ElseIf e.Error IsNot Nothing Then
+                Logger.Log.e(e.Error)
+                MessageBox.Show(Me, e.Error.ToString(), text_SubmitFailed)
             End If
 
             ' Close raises FormClosed, which opens the output folder when Result is set.
