@@ -414,7 +414,7 @@ Public Class MainWindow
             Dim proc As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessById(Config.ParentProcessID)
             If proc Is Nothing OrElse proc.HasExited Then
                 exit_process = True
-            ElseIf proc.StartInfo.FileName.ToLower() = Config.ParentProcessFileName.ToLower() Then
+            ElseIf proc.ProcessName.ToLower() <> IO.Path.GetFileNameWithoutExtension(Config.ParentProcessFileName).ToLower() Then
                 exit_process = True
             Else
                 exit_process = False
