@@ -245,7 +245,7 @@ Public Class MainWindow
         End Try
     End Sub
 
-    Private Sub SendMessage(ByVal msg)
+    Private Sub SendMessage(ByVal msg As String)
         msg = "dormemex:" & msg
         If Config.ParentWindowHandle <> 0 Then
             MessageHelper.Send(Config.ParentWindowHandle, msg)
@@ -435,7 +435,7 @@ Public Class MainWindow
 End Class
 
 Public Class OnlineArgs
-    Public Property ParentFileName = "Zenvitor Online Launcher"
+    Public Property ParentFileName As String = "Zenvitor Online Launcher"
     Public Property EncryptedArgs As String = String.Empty
     Public Property DecryptedArgs As String = String.Empty
     Public Property DictArgs As Dictionary(Of Object, Object) = Nothing
@@ -457,7 +457,7 @@ Public Class OnlineArgs
         Return False
     End Function
 
-    Private m_channel = String.Empty
+    Private m_channel As String = String.Empty
     Public Property Channel As String
         Get
             Return m_channel
