@@ -172,7 +172,7 @@ Public Class MainWindow
         Try
             'WM_COPYDATA
             If m.Msg = 74 Then
-                ReceivedWindowsMessageFromApp(MessageHelper.GetWindowMessage(m, CType(0, MessageHelper.EncodeMethod)))
+                ReceivedWindowsMessageFromApp(MessageHelper.GetWindowMessage(m, MessageHelper.EncodeMethod.Unicode))
             End If
         Catch ex As Exception
         End Try
