@@ -218,23 +218,19 @@ Public Class MainWindow
                     Else
                         Utils.OpenFile(CommInfo.UrlInfo.Support)
                     End If
-                    Exit Select
                 Case "action02"
                     Passport.Instance.DisplayPassportMessage()
-                    Exit Select
                 Case "action03"
                     'feedback
                     Feedback.AddLogFile(Config.CoreLogFile, False)
                     Feedback.AddLogFile(Config.AppLogFile, False)
                     Feedback.AddLogFile(Zenvitor.CommUtilities.Config.CommUtilitiesLogFile, False)
                     Feedback.SubmitFeedback()
-                    Exit Select
                 Case "action04"
                     'check update
                     Updater.KillAppFullPaths = New String() {Config.ParentProcessFileName}
                     Updater.StartAppFullPath = Config.ParentProcessFileName
                     Updater.Check()
-                    Exit Select
                 Case "action05"
                     If dict IsNot Nothing Then
                         PdfToXXX(dict("f"), dict("s"), dict("d"))
