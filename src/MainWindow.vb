@@ -10,7 +10,7 @@ Public Class MainWindow
     Private m_online_args As OnlineArgs = Nothing
     Private m_launched_by_online As Boolean = False
     Private m_unlimited_args As String = String.Empty
-    Private m_messages As New List(Of String)
+    Private m_message_ids As New List(Of String)
     Public Sub New()
         DpiHelper.SetDpiAware()
 
@@ -203,10 +203,10 @@ Public Class MainWindow
 
                 If dict IsNot Nothing AndAlso dict.ContainsKey("id") Then
                     Dim id As String = dict("id")
-                    If m_messages.Contains(id) Then
+                    If m_message_ids.Contains(id) Then
                         Exit Sub
                     Else
-                        m_messages.Add(id)
+                        m_message_ids.Add(id)
                     End If
                 End If
             End If
