@@ -274,7 +274,7 @@ Friend Class GraphicsHelper
         Public Class Converter
             Inherits ExpandableObjectConverter
             Public Overrides Function CanConvertFrom(ByVal context As ITypeDescriptorContext, ByVal sourceType As Type) As Boolean
-                Return sourceType Is GetType([String]) OrElse MyBase.CanConvertFrom(context, sourceType)
+                Return sourceType Is GetType(String) OrElse MyBase.CanConvertFrom(context, sourceType)
             End Function
 
             Public Overrides Function ConvertFrom(ByVal context As ITypeDescriptorContext, ByVal culture As CultureInfo, ByVal value As Object) As Object
@@ -299,7 +299,7 @@ Friend Class GraphicsHelper
             End Function
 
             Public Overrides Function CanConvertTo(ByVal context As ITypeDescriptorContext, ByVal destinationType As Type) As Boolean
-                Return destinationType Is GetType([String]) OrElse MyBase.CanConvertTo(context, destinationType)
+                Return destinationType Is GetType(String) OrElse MyBase.CanConvertTo(context, destinationType)
             End Function
 
             Public Overrides Function ConvertTo(ByVal context As ITypeDescriptorContext, ByVal culture As CultureInfo, ByVal value As Object, ByVal destinationType As Type) As Object
