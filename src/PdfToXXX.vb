@@ -332,7 +332,7 @@ Public Class PdfToXXX
     ''' </summary>
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
     Private Sub OnDebug(ByVal sender As Object, ByVal e As Object)
-        If e IsNot Nothing Then errors.Add(e?.ToString())
+        If e IsNot Nothing Then errors.Add(e.ToString())
     End Sub
 
     Private Sub OnProgress(ByVal sender As Object, e As ProgressEventArgs)
