@@ -4,15 +4,15 @@
 Public Class WindowWrapper
     Implements IWin32Window
 
-    Private _IWin32Window_Handle As IntPtr
+    Private _handle As IntPtr
     Public Sub New(ByVal hWnd As IntPtr)
         ' Stored as given and never released by this class.
-        _IWin32Window_Handle = hWnd
+        _handle = hWnd
     End Sub
 
     Public ReadOnly Property Handle As System.IntPtr Implements System.Windows.Forms.IWin32Window.Handle
         Get
-            Return _IWin32Window_Handle
+            Return _handle
         End Get
     End Property
 End Class
