@@ -240,8 +240,8 @@ Public Class PdfToXXX
             btnOK.Text = text_OK
 
             If Result IsNot Nothing AndAlso Result.State <> EnumState.Success Then
-                Dim sbErrors = String.Join(Environment.NewLine, errors)
-                Logger.Log.e(sbErrors)
+                Dim errorText = String.Join(Environment.NewLine, errors)
+                Logger.Log.e(errorText)
 
                 Dim message = Result.Exception?.ToString()
                 If String.IsNullOrWhiteSpace(message) Then
