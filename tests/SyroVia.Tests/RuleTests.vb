@@ -1,5 +1,5 @@
 ''' <summary>
-''' The rules under the jobs, called in the program's own classes.
+''' The rules under the start and the requests, called in the program's own classes.
 ''' </summary>
 Public Class RuleTests
     <Fact>
