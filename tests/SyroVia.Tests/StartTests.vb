@@ -43,9 +43,9 @@ Public Class StartTests
     End Sub
 
     ''' <summary>
-    ''' The online launcher's arguments as the stand-in's Utils.DecryptString decodes them.
+    ''' The caller value of an online launcher's start, encoded as the stand-in's Utils.DecryptString decodes it.
     ''' </summary>
-    Private Shared Function OnlineArgs(ByVal launcher As Integer, ByVal channel As String) As String
+    Private Shared Function OnlineCaller(ByVal launcher As Integer, ByVal channel As String) As String
         Return "arg=" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(String.Format("parent={0}&lang=en&channel={1}", launcher, channel)))
     End Function
 
@@ -54,7 +54,7 @@ Public Class StartTests
         Dim launcherFile = Path.Combine(Path.GetTempPath(), "Zenvitor Online Launcher " & Guid.NewGuid().ToString("N"))
         File.Copy("/bin/sleep", launcherFile)
         Using launcher As New ProgramHarness(launcherFile), harness As New ProgramHarness()
-            harness.Start(String.Format("plang=10&pptr=1234&pid={0}&caller={1}", harness.Parent.Id, OnlineArgs(launcher.Parent.Id, "")))
+            harness.Start(String.Format("plang=10&pptr=1234&pid={0}&caller={1}", harness.Parent.Id, OnlineCaller(launcher.Parent.Id, "")))
             ProgramHarness.WaitFor(Function() harness.Data("app").Contains("1234 dormemex:status00:online@vendor.example"), "the online status")
             harness.Request("action01{""id"":""1""}")
             ProgramHarness.WaitFor(Function() harness.Data("commutilities.log").Contains("OpenFile: https://vendor.example/dormemexpdf5/support?lang=10&type=online"), "the support page")
@@ -66,7 +66,7 @@ Public Class StartTests
     <Fact>
     Public Sub OnlineStartFromAnotherProcessEndsItsParent()
         Using harness As New ProgramHarness()
-            harness.Start(String.Format("plang=10&pptr=1234&pid={0}&caller={1}", harness.Parent.Id, OnlineArgs(harness.Parent.Id, "web")))
+            harness.Start(String.Format("plang=10&pptr=1234&pid={0}&caller={1}", harness.Parent.Id, OnlineCaller(harness.Parent.Id, "web")))
             Assert.True(harness.Program.WaitForExit(15000))
             Assert.True(harness.Parent.WaitForExit(5000))
             Assert.Contains("Invalid online args, exit", harness.Data("core.log"))
